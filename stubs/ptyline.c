@@ -1,4 +1,4 @@
-/* Stand-in for the line control of a real serial port, for the pseudo-terminals of stubs/devices.
+/* Stand-in for the line control of a real serial port, for the pseudo-terminals of stubs/cable.
  * Put in with LD_PRELOAD, it lets Mono's SerialPort open a pty with the designer's settings: a pty
  * has no modem lines, so the ioctls for DTR and RTS answer as if they were there, and a pty has no
  * parity, so a setting that asks for it is taken without it. Everything else goes through. */
