@@ -230,11 +230,11 @@ Public Class frmMain
                 bitsB0.CopyTo(_outBuff, 0)
                 bitsB1B2.CopyTo(_outBuff, 2)
                 bitsB3.CopyTo(_outBuff, 4)
-                ' Drops unsent data so a stalled port cannot queue old readings.
-                If spOut.BytesToWrite > 0 Then spOut.DiscardOutBuffer()
-                ' Write errors, including the 5 ms timeout, are ignored; _outCount counts only
-                ' completed writes.
+                ' Write errors, including the 5 ms timeout and a closed port, are ignored; _outCount
+                ' counts only completed writes.
                 Try
+                    ' Drops unsent data so a stalled port cannot queue old readings.
+                    If spOut.BytesToWrite > 0 Then spOut.DiscardOutBuffer()
                     spOut.Write(_outBuff, 0, _outBuff.Length)
                     _outCount += 1
                 Catch

@@ -68,6 +68,12 @@ Public Class ConnectTests
             Assert.NotEmpty(Assert.Single(rig.Messages))
             Assert.Same(rig.Part("comIco_err"), rig.Part("appNotifyIcon").Icon)
             Assert.False(rig.Part("timerUpdate").Enabled)
+            ' readings still arriving on the open incoming port are counted and dropped
+            rig.Plx.Write({128, 255}, 0, 2)
+            Assert.True(rig.WaitFor(Function() rig.Part("_inCount") = 1))
+            rig.Plx.Write({128, 255}, 0, 2)
+            Assert.True(rig.WaitFor(Function() rig.Part("_inCount") = 2))
+            Assert.Equal(0.0, rig.Part("_outCount"))
         End Using
     End Sub
 
