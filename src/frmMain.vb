@@ -174,7 +174,7 @@ Public Class frmMain
         If spIn.BytesToRead > 0 Then spIn.DiscardInBuffer()
 
         ' got data
-        Dim aflByte As Byte
+        Dim afrByte As Byte
         Dim lambda As Double
         Dim pos As Integer = 0
 
@@ -208,8 +208,8 @@ Public Class frmMain
                 bitsB0(15) = bitsAfr(7)
 
                 ' byte 1
-                aflByte = _inBuff(pos - 1)
-                lambda = CType(aflByte / 255, Double)
+                afrByte = _inBuff(pos - 1)
+                lambda = afrByte / 255
                 ' Maps the ratio onto 312..1760 (&H138..&H6E0) before the offset. Example: byte
                 ' 128 gives 128/255*1448 + 312 ≈ 1038.8, stored as 1039 with a zero offset.
                 Dim mVolt As Short = CType(lambda * &H5A8 + &H138 + _lambdaOffset, Short)
