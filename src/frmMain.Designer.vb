@@ -28,7 +28,7 @@ Partial Class frmMain
         Me.mnuOpen = New System.Windows.Forms.ToolStripMenuItem
         Me.ToolStripSeparator1 = New System.Windows.Forms.ToolStripSeparator
         Me.mnuReconnect = New System.Windows.Forms.ToolStripMenuItem
-        Me.ToolStripMenuItem1 = New System.Windows.Forms.ToolStripSeparator
+        Me.ToolStripSeparator2 = New System.Windows.Forms.ToolStripSeparator
         Me.mnuExit = New System.Windows.Forms.ToolStripMenuItem
         Me.grpStats = New System.Windows.Forms.GroupBox
         Me.lblOut = New System.Windows.Forms.Label
@@ -69,7 +69,7 @@ Partial Class frmMain
         '
         'menuPopup
         '
-        Me.menuPopup.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuOpen, Me.ToolStripSeparator1, Me.mnuReconnect, Me.ToolStripMenuItem1, Me.mnuExit})
+        Me.menuPopup.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuOpen, Me.ToolStripSeparator1, Me.mnuReconnect, Me.ToolStripSeparator2, Me.mnuExit})
         Me.menuPopup.Name = "menuPopup"
         Me.menuPopup.Size = New System.Drawing.Size(126, 82)
         '
@@ -91,10 +91,10 @@ Partial Class frmMain
         Me.mnuReconnect.Size = New System.Drawing.Size(125, 22)
         Me.mnuReconnect.Text = "&Reconnect"
         '
-        'ToolStripMenuItem1
+        'ToolStripSeparator2
         '
-        Me.ToolStripMenuItem1.Name = "ToolStripMenuItem1"
-        Me.ToolStripMenuItem1.Size = New System.Drawing.Size(122, 6)
+        Me.ToolStripSeparator2.Name = "ToolStripSeparator2"
+        Me.ToolStripSeparator2.Size = New System.Drawing.Size(122, 6)
         '
         'mnuExit
         '
@@ -254,6 +254,6 @@ Partial Class frmMain
     Friend WithEvents mnuExit As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents timerUpdate As System.Windows.Forms.Timer
     Friend WithEvents mnuReconnect As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
 
 End Class
